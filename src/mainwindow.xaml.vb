@@ -124,7 +124,7 @@ Partial Public Class MainWindow
 
         ' A new Thread is a foreground thread by default, so an encode in progress keeps the
         ' process alive after the window closes.
-        Dim zacJob As New Threading.Thread(AddressOf Encodovat)
+        Dim zacJob As New Thread(AddressOf Encodovat)
         zacJob.Start()
     End Sub
 
