@@ -44,7 +44,7 @@ Friend Class WAV
     End Function
 
     Public Overrides Sub nactiTag()
-
+        tag = New STag
     End Sub
 End Class
 

@@ -22,8 +22,8 @@ Partial Public Class MainWindow
     Private Sub ListBox1_Drop(sender As Object, e As DragEventArgs) Handles ListBox1.Drop
         Dim vstupniSoubory As System.Collections.IEnumerable = e.Data.GetData(DataFormats.FileDrop)
         For Each str As String In vstupniSoubory
-            Dim Koncovka = System.IO.Path.GetExtension(str)
-            ' The comparison is case-sensitive, so ".WAV" is skipped. Duplicate paths are not
+            Dim Koncovka = System.IO.Path.GetExtension(str).ToLower
+            ' The comparison ignores case, so ".WAV" is accepted too. Duplicate paths are not
             ' filtered.
             If Koncovka = ".wav" OrElse Koncovka = ".mp3" OrElse Koncovka = ".m4a" OrElse Koncovka = ".mp4" Then
                 ListBox1.Items.Add(str)

@@ -57,4 +57,16 @@ Public Class EncodingTests
             Directory.Delete(slozka, True)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub WavSourceGoesStraightToEncoderWithoutPreviousTag()
+        nastaveni = New cNastaveni
+        tag = New STag With {.Nazev = "Old", .Interpret = "Old", .Album = "Old", .Rok = "1999", .Zanr = "Old"}
+        Dim zdroj = New WAV("take.wav")
+        Assert.True(zdroj.naWave())
+        Assert.Equal("take.wav", zdroj.wav)
+        zdroj.nactiTag()
+        Dim argumenty = New VorbisEncoder().Encodovat(True, "take.ogg", zdroj.wav).StartInfo.Arguments
+        Assert.Equal(" -q 3 --comment C -o ""take.ogg"" ""take.wav""", BezKomentare(argumenty))
+    End Sub
 End Class
