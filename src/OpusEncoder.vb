@@ -23,7 +23,7 @@ Friend Class OpusEncoder
         ' opusenc takes input then output as positional arguments, the reverse of oggenc's -o
         ' order.
         encoder.StartInfo.Arguments &= " " & Chr(34) & wav & Chr(34) & " " & Chr(34) & vystup & Chr(34)
-        encoder.StartInfo.FileName = "tools\opusenc.exe"
+        encoder.StartInfo.FileName = AppPath & "\tools\opusenc.exe"
         Return encoder
     End Function
 End Class

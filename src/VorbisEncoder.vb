@@ -27,7 +27,7 @@ Friend Class VorbisEncoder
         End If
         ' oggenc takes the output after -o, then the input WAV last.
         encoder.StartInfo.Arguments &= " -o " & Chr(34) & vystup & Chr(34) & " " & Chr(34) & wav & Chr(34)
-        encoder.StartInfo.FileName = "tools\oggenc2.exe"
+        encoder.StartInfo.FileName = AppPath & "\tools\oggenc2.exe"
         Return encoder
     End Function
 End Class
