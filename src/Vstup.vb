@@ -60,7 +60,7 @@ Friend Class MP3
         Dim tagReader As Process = New Process
         tagReader.StartInfo.FileName = AppPath & "\tools\madplay.exe"
         tagReader.StartInfo.Arguments = "-T " & Chr(34) & soubor & Chr(34)
-        tagReader.StartInfo.WorkingDirectory = "tools"
+        tagReader.StartInfo.WorkingDirectory = AppPath & "\tools"
         tagReader.StartInfo.UseShellExecute = False
         ' The tag listing is read from standard error.
         tagReader.StartInfo.RedirectStandardError = True
@@ -98,7 +98,7 @@ Friend Class MP4
         Dim tagReader As Process = New Process
         tagReader.StartInfo.FileName = AppPath & "\tools\faad.exe"
         tagReader.StartInfo.Arguments = "-i " & Chr(34) & soubor & Chr(34)
-        tagReader.StartInfo.WorkingDirectory = "tools"
+        tagReader.StartInfo.WorkingDirectory = AppPath & "\tools"
         tagReader.StartInfo.UseShellExecute = False
         tagReader.StartInfo.RedirectStandardError = True
         tagReader.StartInfo.CreateNoWindow = True

@@ -15,9 +15,10 @@ Public Class EncodingTests
     <Fact>
     Public Sub VorbisQualityModePassesQualityTagAndFiles()
         nastaveni = New cNastaveni
+        AppPath = "C:\app"
         tag = New STag With {.Nazev = "Say ""Hi""", .Interpret = "Band", .Album = "C:\", .Rok = "2001", .Zanr = "Rock"}
         Dim proces = New VorbisEncoder().Encodovat(True, "out.ogg", "in.wav")
-        Assert.Equal("tools\oggenc2.exe", proces.StartInfo.FileName)
+        Assert.Equal("C:\app\tools\oggenc2.exe", proces.StartInfo.FileName)
         Assert.Equal(" -q 3 --comment C -t ""Say \""Hi\"""" -a ""Band"" -l ""C:\\"" -d ""2001"" -G ""Rock"" -o ""out.ogg"" ""in.wav""",
                      BezKomentare(proces.StartInfo.Arguments))
     End Sub
@@ -36,9 +37,10 @@ Public Class EncodingTests
     Public Sub OpusPassesBitrateTagAndWavBeforeOutput()
         nastaveni = New cNastaveni
         nastaveni.profilOpus.bitrate = 96
+        AppPath = "C:\app"
         tag = New STag With {.Nazev = "Song", .Interpret = "Band", .Album = "LP", .Rok = "2001", .Zanr = "Jazz"}
         Dim proces = New OpusEncoder().Encodovat(True, "out.opus", "in.wav")
-        Assert.Equal("tools\opusenc.exe", proces.StartInfo.FileName)
+        Assert.Equal("C:\app\tools\opusenc.exe", proces.StartInfo.FileName)
         Assert.Equal(" --bitrate 96 --comment C --title ""Song"" --artist ""Band"" --album ""LP"" --date ""2001"" --genre ""Jazz"" ""in.wav"" ""out.opus""",
                      BezKomentare(proces.StartInfo.Arguments))
     End Sub
@@ -68,5 +70,23 @@ Public Class EncodingTests
         zdroj.nactiTag()
         Dim argumenty = New VorbisEncoder().Encodovat(True, "take.ogg", zdroj.wav).StartInfo.Arguments
         Assert.Equal(" -q 3 --comment C -o ""take.ogg"" ""take.wav""", BezKomentare(argumenty))
+    End Sub
+
+    <Fact>
+    Public Sub Mp3TagIsReadByDecoderOutsideTheCurrentDirectory()
+        Dim slozka = Directory.CreateTempSubdirectory().FullName
+        Try
+            ' On Linux the Windows separators stay inside the names, so "app\tools" is one folder.
+            AppPath = Path.Combine(slozka, "app")
+            Directory.CreateDirectory(AppPath & "\tools")
+            Dim madplay = AppPath & "\tools\madplay.exe"
+            File.WriteAllText(madplay, "#!/bin/sh" & vbLf & "printf ' Title: Song\n Artist: Band\n Year: 2001\n' >&2" & vbLf)
+            File.SetUnixFileMode(madplay, UnixFileMode.UserRead Or UnixFileMode.UserExecute)
+            tag = New STag With {.Album = "Old"}
+            Call New MP3("song.mp3").nactiTag()
+            Assert.Equal(New STag With {.Nazev = "Song", .Interpret = "Band", .Rok = "2001"}, tag)
+        Finally
+            Directory.Delete(slozka, True)
+        End Try
     End Sub
 End Class
