@@ -20,7 +20,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub ListBox1_Drop(sender As Object, e As DragEventArgs) Handles ListBox1.Drop
-        Dim vstupniSoubory As System.Collections.IEnumerable = e.Data.GetData(DataFormats.FileDrop)
+        Dim vstupniSoubory As System.Collections.IEnumerable = If(e.Data.GetData(DataFormats.FileDrop), New String() {})
         For Each str As String In vstupniSoubory
             Dim Koncovka = System.IO.Path.GetExtension(str).ToLower
             ' The comparison ignores case, so ".WAV" is accepted too. Duplicate paths are not
