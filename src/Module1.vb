@@ -293,11 +293,11 @@ Public Module Module1
 
     Public Sub deser()
         Dim deserializer As New XmlSerializer(GetType(cNastaveni))
-        Dim fs As New FileStream(DataPath + "\VorbisOpus.cfg", FileMode.Open)
+        Using fs As New FileStream(DataPath + "\VorbisOpus.cfg", FileMode.Open)
 
         nastaveni = DirectCast(deserializer.Deserialize(fs), cNastaveni)
 
-        fs.Close()
+        End Using
 
         If nastaveni.opus Then
             aktualniProfil = nastaveni.profilOpus
