@@ -57,7 +57,7 @@ Friend Class MP3
         Return naWave("madplay")
     End Function
     Public Overrides Sub nactiTag()
-        Dim tagReader As Process = New Process
+        Using tagReader As Process = New Process
         tagReader.StartInfo.FileName = AppPath & "\tools\madplay.exe"
         tagReader.StartInfo.Arguments = "-T " & Chr(34) & soubor & Chr(34)
         tagReader.StartInfo.WorkingDirectory = AppPath & "\tools"
@@ -83,6 +83,7 @@ Friend Class MP3
         If tag.Interpret = "" Then tag.Interpret = pom
         ' All of standard error is read before waiting, so a full pipe cannot block the decoder.
         tagReader.WaitForExit()
+        End Using
     End Sub
 End Class
 
@@ -95,7 +96,7 @@ Friend Class MP4
         Return naWave("faad")
     End Function
     Public Overrides Sub nactiTag()
-        Dim tagReader As Process = New Process
+        Using tagReader As Process = New Process
         tagReader.StartInfo.FileName = AppPath & "\tools\faad.exe"
         tagReader.StartInfo.Arguments = "-i " & Chr(34) & soubor & Chr(34)
         tagReader.StartInfo.WorkingDirectory = AppPath & "\tools"
@@ -117,5 +118,6 @@ Friend Class MP4
         End While
         If tag.Interpret = "" Then tag.Interpret = pom
         tagReader.WaitForExit()
+        End Using
     End Sub
 End Class
