@@ -35,13 +35,13 @@ Partial Public Class MainWindow
 
     End Sub
 
-    Private Sub Slider1_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double)) Handles sKvalita.ValueChanged
+    Private Sub sKvalita_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double)) Handles sKvalita.ValueChanged
         If OknoNacteno Then
             lKvalita.Content = sKvalita.Value
         End If
     End Sub
 
-    Private Sub Slider2_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double)) Handles sBitrate.ValueChanged
+    Private Sub sBitrate_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double)) Handles sBitrate.ValueChanged
         If OknoNacteno Then
             lBitrate.Content = sBitrate.Value
             ' Writes into whichever profile the last codec switch assigned to aktualniProfil.
@@ -193,7 +193,7 @@ Partial Public Class MainWindow
 
     End Sub
 
-    Private Sub Button5_Click(sender As Object, e As RoutedEventArgs) Handles bSlozka.Click
+    Private Sub bSlozka_Click(sender As Object, e As RoutedEventArgs) Handles bSlozka.Click
 
 
         Dim VstupniSoubory As New Forms.FolderBrowserDialog
