@@ -196,15 +196,15 @@ Partial Public Class MainWindow
     Private Sub bSlozka_Click(sender As Object, e As RoutedEventArgs) Handles bSlozka.Click
 
 
-        Dim VstupniSoubory As New Forms.FolderBrowserDialog
-        With VstupniSoubory
+        Dim dlgSlozka As New Forms.FolderBrowserDialog
+        With dlgSlozka
             .Description = "Vyberte výstupní složku:"
 
             .ShowDialog()
             ' On cancel SelectedPath keeps its previous value, which is initially empty, so the
             ' text box is left as it was.
             If Not .SelectedPath = "" Then
-                tSlozka.Text = VstupniSoubory.SelectedPath
+                tSlozka.Text = dlgSlozka.SelectedPath
             End If
         End With
     End Sub
