@@ -8,6 +8,12 @@ Imports System.Windows.Media.Imaging
 Imports Microsoft.Win32
 Partial Public Class MainWindow
 
+    ''' <summary>
+    ''' Both flags stay False while XAML initialisation raises Checked and ValueChanged events.
+    ''' OknoNacteno is set at the start of Window_Loaded and OknoNastaveno only after
+    ''' NactiNastaveni, so codec switches made while settings load do not overwrite the stored
+    ''' profiles.
+    ''' </summary>
     Dim OknoNacteno As Boolean
     Dim OknoNastaveno As Boolean
 
@@ -95,12 +101,6 @@ Partial Public Class MainWindow
 
     End Sub
 
-    ''' <summary>
-    ''' Both flags stay False while XAML initialisation raises Checked and ValueChanged events.
-    ''' OknoNacteno is set at the start of Window_Loaded and OknoNastaveno only after
-    ''' NactiNastaveni, so codec switches made while settings load do not overwrite the stored
-    ''' profiles.
-    ''' </summary>
     Private Sub Button1_Click(sender As Object, e As RoutedEventArgs) Handles Button1.Click
         ' An empty list, or a custom output folder left blank, does nothing.
         If ListBox1.Items.Count = 0 Then Return
