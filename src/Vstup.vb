@@ -24,10 +24,9 @@ Friend MustInherit Class Vstup
         decoderProces.WaitForExit()
         ' Failure means a positive exit code or no temp.wav in DataPath.
         If decoderProces.ExitCode > 0 Or Not IO.File.Exists(DataPath & "\temp.wav") Then
-            ' 0 and 1 convert to False and True for the Boolean result.
-            Return 0
+            Return False
         Else
-            Return 1
+            Return True
         End If
     End Function
 End Class
@@ -40,7 +39,7 @@ Friend Class WAV
     Public Overrides Function naWave() As Boolean
         ' WAV needs no decoding, so the source file goes to the encoder directly.
         wav = soubor
-        Return 1
+        Return True
     End Function
 
     Public Overrides Sub nactiTag()
