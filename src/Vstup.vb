@@ -65,7 +65,7 @@ Friend Class MP3
         tagReader.StartInfo.RedirectStandardError = True
         tagReader.StartInfo.CreateNoWindow = True
         tagReader.Start()
-        Dim pom As String = ""
+        Dim umelec As String = ""
         ' Replaces the shared tag, so fields absent from the output stay empty.
         tag = New STag
         While tagReader.StandardError.EndOfStream = False
@@ -76,10 +76,10 @@ Friend Class MP3
             If s(0).ToLower = "album" Then tag.Album = s(1).Trim
             If s(0).ToLower = "orchestra" Then tag.Interpret = s(1).Trim
             If s(0).ToLower = "year" Then tag.Rok = s(1).Trim
-            If s(0).ToLower = "artist" Then pom = s(1).Trim
+            If s(0).ToLower = "artist" Then umelec = s(1).Trim
         End While
         ' Orchestra takes precedence; artist is used only when orchestra is missing or empty.
-        If tag.Interpret = "" Then tag.Interpret = pom
+        If tag.Interpret = "" Then tag.Interpret = umelec
         ' All of standard error is read before waiting, so a full pipe cannot block the decoder.
         tagReader.WaitForExit()
         End Using
@@ -103,7 +103,7 @@ Friend Class MP4
         tagReader.StartInfo.RedirectStandardError = True
         tagReader.StartInfo.CreateNoWindow = True
         tagReader.Start()
-        Dim pom As String = ""
+        Dim umelec As String = ""
         tag = New STag
         While tagReader.StandardError.EndOfStream = False
             Dim s = tagReader.StandardError.ReadLine.Trim.Split(New Char() {":"c}, 2)
@@ -113,9 +113,9 @@ Friend Class MP4
             ' album_artist takes precedence over artist, as orchestra does for MP3.
             If s(0).ToLower = "album_artist" Then tag.Interpret = s(1).Trim
             If s(0).ToLower = "date" Then tag.Rok = s(1).Trim
-            If s(0).ToLower = "artist" Then pom = s(1).Trim
+            If s(0).ToLower = "artist" Then umelec = s(1).Trim
         End While
-        If tag.Interpret = "" Then tag.Interpret = pom
+        If tag.Interpret = "" Then tag.Interpret = umelec
         tagReader.WaitForExit()
         End Using
     End Sub
