@@ -9,9 +9,8 @@ Friend Class OpusEncoder
     ''' </summary>
     Public Overrides Function Encodovat(ByVal nastavitTag As Boolean, vystup As String, ByVal wav As String) As System.Diagnostics.Process
         Dim encoder As Process = New Process
-        Dim pom As String = parametry.bitrate.ToString
         ' Opus always encodes by bitrate; there is no quality mode here.
-        encoder.StartInfo.Arguments = " --bitrate " & pom
+        encoder.StartInfo.Arguments = " --bitrate " & parametry.bitrate.ToString
         encoder.StartInfo.Arguments &= " --comment " & Chr(34) & "Encoder=WELLELIN Vorbis/Opus Encoder" & Chr(34)
         If nastavitTag Then
             If tag.Nazev <> "" Then encoder.StartInfo.Arguments &= " --title " & Uvozovky(tag.Nazev)
