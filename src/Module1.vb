@@ -117,8 +117,7 @@ Public Module Module1
             zdroj.nactiTag()
         End If
 
-        Dim wavSoubor As String = zdroj.wav
-        Dim smazatWav As Boolean = True
+        Dim nastavitTag As Boolean = True
         Dim vystup As String
         If VlastniSlozka = False Then
             ' All accepted extensions (".mp3", ".mp4", ".m4a", ".wav") are four characters, so
@@ -133,7 +132,7 @@ Public Module Module1
 
         vystup = kontrolaVystupu(vystup)
 
-        Dim proces As Process = enkoder.Encodovat(smazatWav, vystup, wavSoubor)
+        Dim proces As Process = enkoder.Encodovat(nastavitTag, vystup, zdroj.wav)
         proces.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
 
         proces.Start()
