@@ -116,7 +116,7 @@ Partial Public Class MainWindow
         ' thread cannot read WPF controls.
         If prepsatTag Then NactiTagZOkna()
 
-        vlastniSlozka = Not rStejna.IsChecked
+        VlastniSlozka = Not rStejna.IsChecked
         nastaveni.vystupniSlozka = tSlozka.Text
         nastaveni.opus = rOpus.IsChecked
 
